@@ -1,4 +1,5 @@
 Imports System.IO
+Imports System.Windows.Forms
 Imports SDM6000Upd
 Imports Xunit
 
@@ -68,10 +69,10 @@ Public Class UpdaterTests
     Public Sub BrowseOpensOnFolderOfBoxAndFillsBox()
         Dim fileName As String = NewBin(10)
         Using frm As frmMain = OpenForm("", Path.Combine(DEV_DIR, "old.bin"))
-            Dim tmrAnswer As New System.Windows.Forms.Timer With {.Interval = 200}
+            Dim tmrAnswer As New Timer With {.Interval = 200}
             AddHandler tmrAnswer.Tick, _
                 Sub()
-                    For Each dlg As System.Windows.Forms.Form In System.Windows.Forms.Application.OpenForms
+                    For Each dlg As Form In Application.OpenForms
                         If dlg IsNot frm Then
                             tmrAnswer.Stop()
                             TypeFileName(dlg, "fw.bin")
@@ -88,10 +89,10 @@ Public Class UpdaterTests
     End Sub
 
     ' The file name box is the dialog's editable combo box.
-    Private Shared Sub TypeFileName(ByVal dlg As System.Windows.Forms.Control, ByVal name As String)
-        For Each ctl As System.Windows.Forms.Control In dlg.Controls
-            Dim cmb As System.Windows.Forms.ComboBox = TryCast(ctl, System.Windows.Forms.ComboBox)
-            If cmb IsNot Nothing AndAlso cmb.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDown Then
+    Private Shared Sub TypeFileName(ByVal dlg As Control, ByVal name As String)
+        For Each ctl As Control In dlg.Controls
+            Dim cmb As ComboBox = TryCast(ctl, ComboBox)
+            If cmb IsNot Nothing AndAlso cmb.DropDownStyle = ComboBoxStyle.DropDown Then
                 cmb.Text = name
             End If
         Next

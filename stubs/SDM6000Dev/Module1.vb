@@ -132,7 +132,7 @@ Module Module1
             Case "UX,W,"
                 eraseTabs = "0"
                 sdColor = "0"
-                Console.WriteLine("Reset to defaults: erase tabs 0, color 0")
+                Console.WriteLine("Reset to defaults: erase tabs " & eraseTabs & ", color " & sdColor)
                 Return ACK
         End Select
         Return NAK
