@@ -12,13 +12,18 @@ Friend Module Helpers
     Public Const PORT_OLD As String = "/dev/ttyUSBold"
     Public Const PORT_OTHER As String = "/dev/ttyUSBother"
     Public Const PORT_MUTE As String = "/dev/ttyUSBmute"
+    Public Const PORT_SMALL As String = "/dev/ttyUSBsmall"
+    Public Const PORT_GONE As String = "/dev/ttyUSBgone"
 
-    ' Opens the drop-down, as a user does, and picks the port from the list it fills.
+    ' Opens the drop-down, as a user does, and picks the port from the list it fills. PORT_GONE is
+    ' listed, then removed, as an adapter pulled out after the list was filled.
     Public Sub PickPort(ByVal cmb As ComboBox, ByVal port As String)
+        If port = PORT_GONE Then File.WriteAllText(PORT_GONE, "")
         cmb.DroppedDown = True
         cmb.DroppedDown = False
         cmb.SelectedItem = port
         Assert.Equal(port, cmb.Text)
+        If port = PORT_GONE Then File.Delete(PORT_GONE)
     End Sub
 
     ' What the stand-in on PORT_DEVICE has printed.

@@ -51,11 +51,17 @@ Public Class ScreenShotTests
     End Sub
 
     <Fact>
-    Public Sub BothButtonsNeedComPort()
+    Public Sub BothButtonsNeedComPortThatOpens()
         Using frm As frmMain = OpenForm(""), answerer As New Answerer()
             frm.btnSS.PerformClick()
             frm.btnDefault.PerformClick()
             Assert.Equal({"No COM port.", "No COM port."}, answerer.Texts)
+        End Using
+        Using frm As frmMain = OpenForm(PORT_GONE), answerer As New Answerer()
+            frm.btnSS.PerformClick()
+            frm.btnDefault.PerformClick()
+            Assert.Equal(2, answerer.Texts.Count)
+            Assert.DoesNotContain("Default?", answerer.Texts)
         End Using
     End Sub
 

@@ -31,15 +31,29 @@ Public Class UpdaterTests
         Return fileName
     End Function
 
+    ' A second click on Start while the update runs does nothing.
     <Fact>
     Public Sub UpdateWritesFileAtBankThatPage0080Picks()
         Dim fileName As String = NewBin(1000)
         Dim bankByte As Byte = ReadFlash(&H8000, 1)(0)
+        Dim clickedAgain As Boolean = False
 
-        Dim result As String = RunStart(PORT_DEVICE, fileName, "OK", "OK")
-
-        Assert.Equal("Write page 100%|Current Version=10100" & vbCrLf & "Update?|" & _
-            "Update has been completed. Please turn on the power of equipment again.", result)
+        Using frm As frmMain = OpenForm(PORT_DEVICE, fileName), answerer As New Answerer("OK", "OK"), _
+            tmrClick As New Timer With {.Interval = 50}
+            AddHandler tmrClick.Tick, _
+                Sub()
+                    If frm.lblStatus.Text.StartsWith("Write page") And Not clickedAgain Then
+                        clickedAgain = True
+                        frm.btnStart.PerformClick()
+                    End If
+                End Sub
+            tmrClick.Start()
+            frm.btnStart.PerformClick()
+            Assert.True(clickedAgain)
+            Assert.Equal({"Current Version=10100" & vbCrLf & "Update?", _
+                "Update has been completed. Please turn on the power of equipment again."}, answerer.Texts)
+            Assert.Equal("Write page 100%", frm.lblStatus.Text)
+        End Using
         Dim address As Integer = If(bankByte = &HFF, &H280000, &H100000)
         Assert.Equal(File.ReadAllBytes(fileName), ReadFlash(address, 1000))
         Assert.Equal(If(bankByte = &HFF, 0, &HFF), CInt(ReadFlash(&H8000, 1)(0)))
@@ -52,6 +66,14 @@ Public Class UpdaterTests
         Assert.Equal("File can't read.|", RunStart(PORT_DEVICE, Path.Combine(DEV_DIR, "none.bin")))
         Assert.Equal("Old version.|", RunStart(PORT_OLD, fileName))
         Assert.Equal("Comm fail (RCR).|", RunStart(PORT_MUTE, fileName))
+        Assert.Matches("^\|[^|]+$", RunStart(PORT_GONE, fileName))
+    End Sub
+
+    ' The first sector lies outside this device's flash: its erase is refused every time.
+    <Fact>
+    Public Sub UpdateStopsWhenSectorKeepsFailingErase()
+        Assert.Equal("Comm fail (ELC).|Current Version=10100" & vbCrLf & "Update?", _
+            RunStart(PORT_SMALL, NewBin(10), "OK"))
     End Sub
 
     <Fact>

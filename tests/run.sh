@@ -18,6 +18,8 @@ start() {
 start test
 start old 00045
 start other 10100 SDM5000
+head -c 65536 /dev/zero | tr '\0' '\377' > $dev/small.img
+start small
 socat pty,raw,echo=0,link=/dev/ttyUSBmute pty,raw,echo=0 &
 packages=$(dotnet nuget locals global-packages -l | sed 's/^global-packages: //')
 LD_PRELOAD=$PWD/stubs/ptyserial.so mono "$packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe" \

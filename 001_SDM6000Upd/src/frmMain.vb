@@ -29,7 +29,7 @@ Public Class frmMain
             FileName = "D:\bootloader2.bin"
         End If
 
-        fs = New FileStream(FileName, FileMode.Open)
+        fs = New FileStream(FileName, FileMode.Open, FileAccess.Read)
         br = New BinaryReader(fs)
 
         binData = br.ReadBytes(fs.Length)
@@ -55,7 +55,14 @@ Err1:
 
         Dim result As Boolean = False
         SerialPort1.PortName = cmbCOM.Text
-        result = CommSdm6000()
+        btnStart.Enabled = False
+        Try
+            result = CommSdm6000()
+        Catch ex As System.Exception
+            SerialPort1.Close()
+            MessageBox.Show(ex.Message, "System Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+        End Try
+        btnStart.Enabled = True
 
     End Sub
 
@@ -204,11 +211,13 @@ Err1:
         retryWrite = 0
         cntTotal = 0
         cntTotalPrev = 0
+        retryCnt(MAX_RETRY_CNT) = 0
 
         Dim strStat As String = ""
         ' Each pass erases one sector, then writes up to 16 pages (4096 \ 256) into it. If the
         ' erase or any page fails, the same sector is erased and refilled from its first page,
-        ' because retryClear and retryWrite only advance on success.
+        ' because retryClear and retryWrite only advance on success. After MAX_RETRY_CNT failures
+        ' in a row the update stops.
         While (True)
             ' Each erased sector weighs SECT_RATE pages. Example: 384 sectors and a 4096-page file
             ' give 384 * 5 + 4096 = 6016 units in total.
@@ -234,6 +243,7 @@ Err1:
             Dim strAddrClear As String = Hex(FLASH_ADDRESS \ FLASH_SIZE_SECTOR + retryClear).PadLeft(4, "0"c)
             If SendCommand("EL,C," & strAddrClear, res) = 0 Or CheckSum(res) = False Or GetCmdData(res) = strAddrClear & "," & NAK Then
                 lblStatus.Text = "Comm fail (ELC)."
+                retryCnt(MAX_RETRY_CNT) = retryCnt(MAX_RETRY_CNT) + 1
                 result = False
             Else
                 ' Once every page is written, the remaining sectors are still erased until
@@ -295,6 +305,9 @@ Err1:
             If result Then
                 cntTotal += SECT_RATE
                 retryClear = retryClear + 1
+                retryCnt(MAX_RETRY_CNT) = 0
+            ElseIf retryCnt(MAX_RETRY_CNT) = MAX_RETRY_CNT Then
+                Exit While
             End If
         End While
 
@@ -306,7 +319,8 @@ Err1:
             Dim strAddrJp As String = "0008"
             If SendCommand("EL,C," & strAddrJp, res) = 0 Or CheckSum(res) = False Or GetCmdData(res) = strAddrJp & "," & NAK Then
                 lblStatus.Text = "Comm fail (ELC2)."
-                result = False
+                SerialPort1.Close()
+                Return False
             End If
             '先頭1byteのみ書き換え
             Dim strAddrJp2 As String = "0080"

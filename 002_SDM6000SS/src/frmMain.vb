@@ -88,7 +88,12 @@ ERR_SendCommand:
         Dim ret As Boolean
 
         ' Every path after opening leaves through EXIT_CommWrite, which closes the port.
-        SerialPort1.Open()
+        Try
+            SerialPort1.Open()
+        Catch ex As System.Exception
+            MessageBox.Show(ex.Message)
+            Return False
+        End Try
 
         'Screen shot start command
         strSend = "SS,W,"
@@ -177,7 +182,12 @@ EXIT_CommWrite:
         End If
         SerialPort1.PortName = cmbCOM.Text
         ' The port is opened before the confirmation and closed whichever button is chosen.
-        SerialPort1.Open()
+        Try
+            SerialPort1.Open()
+        Catch ex As System.Exception
+            MessageBox.Show(ex.Message)
+            Exit Sub
+        End Try
 
         commStr = ""
         If MessageBox.Show("Default?", "SDM-6000 SS", MessageBoxButtons.OKCancel, _

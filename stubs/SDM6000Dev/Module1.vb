@@ -19,6 +19,7 @@ Module Module1
     Private Const SHOT_POLLS As Integer = 3
 
     Private flash As FileStream
+    Private flashSize As Integer = FLASH_SIZE
     Private version As String = "10100"
     Private model As String = "SDM6000"
     Private eraseTabs As String = "0"
@@ -29,11 +30,14 @@ Module Module1
         If args.Length > 2 Then version = args(2)
         If args.Length > 3 Then model = args(3)
 
-        ' A new image is all FF, as erased flash.
+        ' A new image is all FF, as erased flash. An existing one keeps its size, so a smaller
+        ' file stands for a device with less flash.
         Dim isNew As Boolean = Not File.Exists(args(1))
         flash = New FileStream(args(1), FileMode.OpenOrCreate, FileAccess.ReadWrite, FileShare.ReadWrite)
         If isNew Then
             FillFF(0, FLASH_SIZE)
+        Else
+            flashSize = CInt(flash.Length)
         End If
 
         Dim port As New SerialPort(args(0), 921600, Parity.Even)
@@ -152,7 +156,7 @@ Module Module1
         Dim num As Integer
         If arg.Length <> 4 + dataLen OrElse Not Integer.TryParse(Left(arg, 4), _
             NumberStyles.AllowHexSpecifier, CultureInfo.InvariantCulture, num) Then Return -1
-        If (num + 1) * unitSize > FLASH_SIZE Then Return -1
+        If (num + 1) * unitSize > flashSize Then Return -1
         Return num
     End Function
 
