@@ -19,7 +19,6 @@ Module Module1
     Private Const SHOT_POLLS As Integer = 3
 
     Private flash As FileStream
-    Private flashSize As Integer = FLASH_SIZE
     Private version As String = "10100"
     Private model As String = "SDM6000"
     Private eraseTabs As String = "0"
@@ -36,8 +35,6 @@ Module Module1
         flash = New FileStream(args(1), FileMode.OpenOrCreate, FileAccess.ReadWrite, FileShare.ReadWrite)
         If isNew Then
             FillFF(0, FLASH_SIZE)
-        Else
-            flashSize = CInt(flash.Length)
         End If
 
         Dim port As New SerialPort(args(0), 921600, Parity.Even)
@@ -156,7 +153,7 @@ Module Module1
         Dim num As Integer
         If arg.Length <> 4 + dataLen OrElse Not Integer.TryParse(Left(arg, 4), _
             NumberStyles.AllowHexSpecifier, CultureInfo.InvariantCulture, num) Then Return -1
-        If (num + 1) * unitSize > flashSize Then Return -1
+        If (num + 1) * unitSize > flash.Length Then Return -1
         Return num
     End Function
 
