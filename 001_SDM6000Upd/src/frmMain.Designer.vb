@@ -13,11 +13,11 @@ Partial Public Class frmMain
         End Try
     End Sub
 
-    '--- <Windows の forms デザイナによって必要です。"
+    'Windows フォーム デザイナで必要です。
     Private components As System.ComponentModel.IContainer
 
-    'メモ: 以下のプロシージャは Windows の forms デザイナで必要です。
-    'Windows の forms デザイナを使用して変更してください。
+    'メモ: 以下のプロシージャは Windows フォーム デザイナで必要です。
+    'Windows フォーム デザイナを使用して変更してください。
     'コードエディタを使って変更しないでください。
     <System.Diagnostics.DebuggerStepThrough()> Private Sub InitializeComponent()
         Me.components = New System.ComponentModel.Container

@@ -15,7 +15,7 @@ Public Class frmMain
     Private binData() As Byte
     Private retryCnt(MAX_RETRY_CNT) As Integer
 
-    Private Sub frmSDM6000Upd_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub frmMain_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
     End Sub
 
     Private Function LoadBin() As Boolean

@@ -9,7 +9,7 @@ Namespace My.Resources
 
         Private resourceCulture As Global.System.Globalization.CultureInfo
 
-        '/<summary>
+        '<summary>
         '返す ResourceManager インスタンスのキャッシュ。
         '</summary>
         <Global.System.ComponentModel.EditorBrowsableAttribute(Global.System.ComponentModel.EditorBrowsableState.Advanced)> _
@@ -23,7 +23,7 @@ Namespace My.Resources
             End Get
         End Property
 
-        '/<summary>
+        '<summary>
         '現在のスレッドの Culture プロパティをすべての
         'リソース参照に対してオーバーライドします
         '現在のスレッドの CurrentUICulture プロパティ。
